@@ -1,0 +1,14 @@
+<%-- Stand-in for the program's sign-in service: signs in any staff name typed here. --%>
+<%@ Page Language="vb" AutoEventWireup="false" EnableEventValidation="false" Inherits="Stubs_Login" %>
+<!DOCTYPE html>
+<html>
+<head runat="server">
+    <title>Sign in (stand-in)</title>
+</head>
+<body>
+    <form id="form1" runat="server">
+        Staff name: <asp:TextBox ID="txtStaffName" runat="server" />
+        <asp:Button ID="btnSignIn" runat="server" Text="Sign in" />
+    </form>
+</body>
+</html>
