@@ -17,7 +17,7 @@
         <button id="btnHomePage" runat="server" type="button" causesvalidation="false"></button>
         <button id="btnCreateDocument" runat="server" type="button" causesvalidation="false"></button>
         <button id="btnCreateDocumentfromTemplate" runat="server" type="button" causesvalidation="false"></button>
-        <button id="btnSearchRequestDocument" runat="server" type="button" causesvalidation="false" visible="false"></button>
+        <button id="btnSearchRequestDocument" runat="server" type="button" causesvalidation="false">Search Request Document</button>
         <button id="btnSeachDocument" runat="server" type="button" causesvalidation="false"></button>
         <button id="btnSave" runat="server" type="button" validationgroup="Save"></button>
         <button id="btnTemplate" runat="server" type="button" causesvalidation="false" visible="false"></button>

@@ -18,6 +18,7 @@ Public Class Browser
 
     Public Sub New(Optional ByVal signIn As Boolean = True)
         client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer, .AllowAutoRedirect = False})
+        client.DefaultRequestHeaders.Add("User-Agent", "Mozilla/5.0 (X11; Linux x86_64) Chrome/120.0 Safari/537.36")
         If signIn Then
             Open("stubs/Login.aspx").Post("", "txtStaffName", "Somchai", "btnSignIn", "Sign in")
         End If
@@ -69,6 +70,25 @@ Public Class Browser
         If Location Is Nothing Then Assert.True(response.IsSuccessStatusCode, Html)
         Return Me
     End Function
+
+    'a document as the user makes it from the plain page: Add or Reduce, Create, then Save with a note; the browser is then at Action=2
+    Public Shared Function SavedDocument(ByVal addStock As Boolean) As Browser
+        CloseWorkingDocuments()
+        Dim b As Browser = New Browser().Open(PageUrl)
+        If addStock Then b.Post("ddlAddReduce", "ddlAddReduce", "1")
+        Return b.Post("btnCreateDocument").Follow().Post("btnSave", "txtNote", "test note").Follow()
+    End Function
+
+    'types the code, then saves the line with that amount and unit
+    Public Function AddLine(ByVal code As String, ByVal amount As String, ByVal unitID As String) As Browser
+        Return Post("txtCode", "txtCode", code).Post("btnSaveMaterial", "txtAmount", amount, "ddlUnit", unitID)
+    End Function
+
+    Public ReadOnly Property RedirectPath As String
+        Get
+            Return New Uri(New Uri(Url), Location).PathAndQuery
+        End Get
+    End Property
 
     'the options of a list, as value=text
     Public Function Options(ByVal id As String) As String()
