@@ -86,7 +86,9 @@ Public Class PageTests
 
     <Fact>
     Public Sub SaveLine_AddsIt_AndOnReducingDocumentAmountAboveStockAlertsAndAddsNothing()
-        Dim b As Browser = Browser.SavedDocument(True).AddLine("M001", "2", "2")
+        Dim b As Browser = Browser.SavedDocument(True)
+        Assert.Matches("id=""btnSaveMaterial""[^>]*onclick=""if \(this.sent\) return false; this.sent = true;__doPostBack", b.Html)
+        b.AddLine("M001", "2", "2")
         Assert.StartsWith("/src/AddReduceStock_New.aspx?Action=2&", b.RedirectPath)
         Assert.Matches("^M001\|2\|2\.0000\|<span style=""color:blue;"">[\d.]+ Kilogram</span>$", Line(b, 1))
         b = Browser.SavedDocument(False).AddLine("M003", CStr(Db.Stock(1, 3) + 1), "3")

@@ -36,6 +36,7 @@ Public Class Browser
 
     'posts the form with the given name/value pairs changed; target is the control that posts back
     Public Function Post(ByVal target As String, ByVal ParamArray changes() As String) As Browser
+        If target <> "" Then Assert.Matches("(__doPostBack|WebForm_DoPostback)\(\\?(&#39;|&quot;)" & target & "\\?(&#39;|&quot;)", Html)
         Dim form As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Html, "<(input|select|textarea)\b([^>]*)>(?:(.*?)</\1>)?", RegexOptions.Singleline)
             Dim attrs As String = m.Groups(2).Value
