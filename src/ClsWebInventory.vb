@@ -108,9 +108,12 @@ Namespace ClsWebInventory
 
             Public Shared Function Month(ByVal langID As Integer) As List(Of DropDownListDate_Data)
                 Dim listMonths As List(Of DropDownListDate_Data) = NewList(langID)
-                Dim names As DateTimeFormatInfo = New CultureInfo(If(langID = 2, "th-TH", "en-US")).DateTimeFormat
+                Dim names() As String = CultureInfo.InvariantCulture.DateTimeFormat.MonthNames
+                If langID = 2 Then
+                    names = New String() {"มกราคม", "กุมภาพันธ์", "มีนาคม", "เมษายน", "พฤษภาคม", "มิถุนายน", "กรกฎาคม", "สิงหาคม", "กันยายน", "ตุลาคม", "พฤศจิกายน", "ธันวาคม"}
+                End If
                 For m As Integer = 1 To 12
-                    listMonths.Add(New DropDownListDate_Data With {.Value = m, .Text = names.GetMonthName(m)})
+                    listMonths.Add(New DropDownListDate_Data With {.Value = m, .Text = names(m - 1)})
                 Next
                 Return listMonths
             End Function

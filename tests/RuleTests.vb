@@ -79,7 +79,7 @@ Public Class RuleTests
     Public Sub DateLists_StartWithNoDate_ThenTheYearsAroundNow()
         Dim years As List(Of ClsWebInventory.DropDownListDate_Data) = ClsWebInventory.Shops.DropDownListDate.Year(1, 2, 1)
         Assert.Equal({-1, Now.Year - 2, Now.Year - 1, Now.Year, Now.Year + 1}, From y In years Select y.Value)
-        Assert.Equal(-1, ClsWebInventory.Shops.DropDownListDate.Month(2)(0).Value)
+        Assert.Equal({"-1 ไม่ระบุ", "1 มกราคม"}, From m In ClsWebInventory.Shops.DropDownListDate.Month(2).Take(2) Select m.Value & " " & m.Text)
         Assert.Equal({-1, 1}, From d In ClsWebInventory.Shops.DropDownListDate.Day(1).Take(2) Select d.Value)
     End Sub
 
