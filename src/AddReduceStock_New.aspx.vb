@@ -97,7 +97,7 @@ Partial Public Class Inventory_AddReduceStock_New
                 Response.Redirect("../logout.aspx")
             End If
 
-            If Request.QueryString("StaffID") Is Nothing = False And IsNumeric(Request.QueryString("StaffID")) = True Then
+            If Request.QueryString("StaffID") Is Nothing = False And IsNumeric(Request.QueryString("StaffID")) = True And Request.QueryString("StaffID") = User.Identity.Name Then
                 staffID = CInt(Request.QueryString("StaffID"))
             Else
                 Response.Redirect("../logout.aspx")

@@ -1,4 +1,4 @@
-<%-- Stand-in for the program's sign-in service: signs in any staff name typed here. --%>
+<%-- Stand-in for the program's sign-in service: signs in any staff ID typed here. --%>
 <%@ Page Language="vb" AutoEventWireup="false" EnableEventValidation="false" Inherits="Stubs_Login" %>
 <!DOCTYPE html>
 <html>
@@ -7,7 +7,7 @@
 </head>
 <body>
     <form id="form1" runat="server">
-        Staff name: <asp:TextBox ID="txtStaffName" runat="server" />
+        Staff ID: <asp:TextBox ID="txtStaffID" runat="server" />
         <asp:Button ID="btnSignIn" runat="server" Text="Sign in" />
     </form>
 </body>

@@ -23,8 +23,9 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub VisitNotSignedInOrWithoutStaffParameters_GoesToLogout()
+    Public Sub VisitNotSignedInOrWithoutStaffParametersOrAsAnotherStaff_GoesToLogout()
         Assert.Equal("/logout.aspx", New Browser(False).Open(PageUrl).RedirectPath)
+        Assert.Equal("/logout.aspx", New Browser().Open(PageUrl.Replace("StaffID=1", "StaffID=2")).RedirectPath)
         For Each name As String In {"LangID", "StaffID", "StaffRoleID"}
             Assert.Equal("/logout.aspx", New Browser().Open(Regex.Replace(PageUrl, name & "=\d+&?", "")).RedirectPath)
         Next

@@ -20,7 +20,7 @@ Public Class Browser
         client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer, .AllowAutoRedirect = False})
         client.DefaultRequestHeaders.Add("User-Agent", "Mozilla/5.0 (X11; Linux x86_64) Chrome/120.0 Safari/537.36")
         If signIn Then
-            Open("stubs/Login.aspx").Post("", "txtStaffName", "Somchai", "btnSignIn", "Sign in")
+            Open("stubs/Login.aspx").Post("", "txtStaffID", "1", "btnSignIn", "Sign in")
         End If
     End Sub
 
