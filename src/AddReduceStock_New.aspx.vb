@@ -943,7 +943,6 @@ Partial Public Class Inventory_AddReduceStock_New
                 Else
                     Me.btnCreateDocument.Disabled = True
                 End If
-                Me.btnCreateDocument.Disabled = False
                 Me.btnSeachDocument.Disabled = False
 
                 Me.btnSave.Disabled = True
@@ -1466,7 +1465,6 @@ Partial Public Class Inventory_AddReduceStock_New
             Call CheckDocument(staffID, resultText, foundDocument, docData)
             Call DisableButton(docData)
             Call ShowReport(docData, FocusControl.Initail)
-            Response.Redirect("AddReduceStock_New.aspx?Action=1&DocumentID=" & Me.hdfDocumentID.Value & "&DocumentShopID=" & Me.hdfDocumentShopID.Value & pms_url)
 
         End If
 
@@ -1612,6 +1610,7 @@ Partial Public Class Inventory_AddReduceStock_New
             End If
 
         Catch ex As Exception
+            msgResponse.Text = ex.Message
         End Try
 
     End Sub
@@ -1724,7 +1723,6 @@ Partial Public Class Inventory_AddReduceStock_New
             End If
         Else
             ReDim docDetailIds(-1)
-            ReDim Preserve docDetailIds(docDetailIds.Length)
         End If
 
         Dim foundDocument As Boolean
