@@ -499,7 +499,7 @@ Partial Public Class Inventory_AddReduceStock_New
 
                     focusMaterialCode = docData.DocDetailList.Item(i).MaterialCode
                     focusUnitID = docData.DocDetailList.Item(i).UnitID
-                    sumPrice = docData.DocDetailList.Item(i).Amount.ToString("###0.00", InvC)
+                    sumPrice = docData.DocDetailList.Item(i).Amount
                     idx_focuse = -1
                     Me.hdfIndexList.Value = i
 
@@ -516,7 +516,7 @@ Partial Public Class Inventory_AddReduceStock_New
                             htmlTr.Append("<tr class=""row0""" & strTrStyle & ">")
                             val = 0
                         End If
-                        htmlTr.Append("<td style=""text-align:center;"">" & CInt(i + 1) & "</td>") 'no
+                        htmlTr.Append("<td style=""text-align:center;"">" & (i + 1) & "</td>") 'no
                         htmlTr.Append("<td style=""text-align:center;"">" & "<input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & docData.DocDetailList.Item(i).DocDetailID & """></td>") '#check
                         If docData.DocumentStatus = 1 Then
                             htmlTr.Append("<td style=""text-align:left;"">" & "<a href=""AddReduceStock_New.aspx?Action=3&ModeEdit=1&DocDetailID=" & docData.DocDetailList.Item(i).DocDetailID & "&DocumentID=" & Me.hdfDocumentID.Value & "&DocumentShopID=" & Me.hdfDocumentShopID.Value & pms_url & """>" & docData.DocDetailList.Item(i).MaterialCode & "</a></td>") 'code
@@ -539,7 +539,7 @@ Partial Public Class Inventory_AddReduceStock_New
                             htmlTr2.Append("<tr class=""row0""" & strTrStyle & ">")
                             val = 0
                         End If
-                        htmlTr2.Append("<td style=""text-align:center;"">" & CInt(i + 1) & "</td>") 'no
+                        htmlTr2.Append("<td style=""text-align:center;"">" & (i + 1) & "</td>") 'no
                         htmlTr2.Append("<td style=""text-align:center;"">" & "<input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & docData.DocDetailList.Item(i).DocDetailID & """></td>") '#check
                         If docData.DocumentStatus = 1 Then
                             htmlTr2.Append("<td style=""text-align:left;"">" & "<a href=""AddReduceStock_New.aspx?Action=3&ModeEdit=1&DocDetailID=" & docData.DocDetailList.Item(i).DocDetailID & "&DocumentID=" & Me.hdfDocumentID.Value & "&DocumentShopID=" & Me.hdfDocumentShopID.Value & pms_url & """>" & docData.DocDetailList.Item(i).MaterialCode & "</a></td>") 'code
@@ -1240,7 +1240,7 @@ Partial Public Class Inventory_AddReduceStock_New
             If objInv.AddDocDetailForTransferRequest(docData, materialId, Amount, UnitId, resultText) = False Then
                 Return False
             Else
-                objDB.sqlExecute("update docdetail set ExtraText1='" & MySqlHelper.EscapeString(extra_text1.ToString) & "' where DocDetailID=" & docData.DocDetailList.Count & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
+                objDB.sqlExecute("update docdetail set ExtraText1='" & MySqlHelper.EscapeString(extra_text1) & "' where DocDetailID=" & docData.DocDetailList.Count & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
 
                 Return True
             End If
@@ -1258,7 +1258,7 @@ Partial Public Class Inventory_AddReduceStock_New
                 Return False
             Else
 
-                objDB.sqlExecute("update docdetail set ExtraText1='" & MySqlHelper.EscapeString(extra_text1.ToString) & "' where DocDetailID=" & indexList + 1 & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
+                objDB.sqlExecute("update docdetail set ExtraText1='" & MySqlHelper.EscapeString(extra_text1) & "' where DocDetailID=" & indexList + 1 & " and documentid=" & docData.DocumentID & " and shopid=" & docData.DocumentShopID, objCnn)
                 Return True
 
             End If
@@ -1582,7 +1582,7 @@ Partial Public Class Inventory_AddReduceStock_New
                 End If
 
                 If chkIsMinus = 0 Then
-                    If Convert.ToDouble(price) > hdfStockOnHand.Value Then
+                    If price > hdfStockOnHand.Value Then
                         Me.Page.ClientScript.RegisterStartupScript(Me.GetType, "StockAlert", "alert('! สต๊อกสินค้าไม่เพียงพอต่อการปรับสต๊อก กรุณาตรวจสอบสต๊อกสินค้าอีกครั้ง');", True)
                         Exit Sub
                     End If
