@@ -437,9 +437,9 @@ Partial Public Class Inventory_AddReduceStock_New
 
             AddReduceStockTypeData(Me.langID)
             If dtDocType.Rows(0)("MovementInStock") = 1 Then
-                Me.ddlAddReduce.SelectedValue = 1
+                Me.ddlAddReduce.SelectedValue = AddReduceStockType.Add
             Else
-                Me.ddlAddReduce.SelectedValue = 2
+                Me.ddlAddReduce.SelectedValue = AddReduceStockType.Reduce
             End If
             SearchDocumentType(CInt(Me.ddlAddReduce.SelectedValue))
         End If
@@ -881,14 +881,14 @@ Partial Public Class Inventory_AddReduceStock_New
         Select Case lang_id
             Case 2
                 Me.ddlAddReduce.Items.Insert(0, "ใบปรับลดสต๊อก")
-                Me.ddlAddReduce.Items(0).Value = 2
+                Me.ddlAddReduce.Items(0).Value = AddReduceStockType.Reduce
                 Me.ddlAddReduce.Items.Insert(1, "ใบปรับเพิ่มสต๊อก")
-                Me.ddlAddReduce.Items(1).Value = 1
+                Me.ddlAddReduce.Items(1).Value = AddReduceStockType.Add
             Case 1
                 Me.ddlAddReduce.Items.Insert(0, "Reduce Stock")
-                Me.ddlAddReduce.Items(0).Value = 2
+                Me.ddlAddReduce.Items(0).Value = AddReduceStockType.Reduce
                 Me.ddlAddReduce.Items.Insert(1, "Add Stock")
-                Me.ddlAddReduce.Items(1).Value = 1
+                Me.ddlAddReduce.Items(1).Value = AddReduceStockType.Add
         End Select
     End Sub
 
@@ -1570,7 +1570,7 @@ Partial Public Class Inventory_AddReduceStock_New
             End If
 
 
-            If Me.ddlAddReduce.SelectedValue = 2 Then
+            If Me.ddlAddReduce.SelectedValue = AddReduceStockType.Reduce Then
                 Dim getIsMinus As New DataTable
                 Dim chkIsMinus As Integer = 0
 
@@ -1643,7 +1643,7 @@ Partial Public Class Inventory_AddReduceStock_New
         Dim foundDocument As Boolean
         If LoadNewDocument(documentShopID, documentId, 0, 0, resultText) = True Then
             If docData.DocDetailList.Count > 0 Then
-                If Me.ddlAddReduce.SelectedValue = 2 Then
+                If Me.ddlAddReduce.SelectedValue = AddReduceStockType.Reduce Then
 
                     If CheckMaterialInSockForTransfer(docData, ListMaterialInStock) = True Then
                         If ApproveDocument(docData, resultText) = False Then
