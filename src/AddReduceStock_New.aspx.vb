@@ -375,7 +375,7 @@ Partial Public Class Inventory_AddReduceStock_New
         Dim htmlFooter As System.Text.StringBuilder
         Dim focusUnitID As Integer = 0
 
-        Dim sumPrice As Decimal = 0.0
+        Dim amount As Decimal = 0.0
 
         If Me.docData.DocumentStatus = -1 Then
             Me.lbDocumentStatus.Text = "-"
@@ -499,7 +499,7 @@ Partial Public Class Inventory_AddReduceStock_New
 
                     focusMaterialCode = docData.DocDetailList.Item(i).MaterialCode
                     focusUnitID = docData.DocDetailList.Item(i).UnitID
-                    sumPrice = docData.DocDetailList.Item(i).Amount
+                    amount = docData.DocDetailList.Item(i).Amount
                     idx_focuse = -1
                     Me.hdfIndexList.Value = i
 
@@ -595,7 +595,7 @@ Partial Public Class Inventory_AddReduceStock_New
                 Me.btnSaveMaterial.Disabled = False
 
                 Me.txtCode.Text = focusMaterialCode
-                Me.txtAmount.Text = sumPrice.ToString("###0.00", InvC)
+                Me.txtAmount.Text = amount.ToString("###0.00", InvC)
 
                 Me.lbMaterialName.Text = editRows(0).MaterialName
                 lbMaterialName.ForeColor = Color.Black
@@ -631,7 +631,7 @@ Partial Public Class Inventory_AddReduceStock_New
                     Call UnitName(Me.docData, FocusControl.Code, selectDocDetailId, editRows(0).MaterialID, -1, Request.QueryString("DocumentShopID"))
 
                     If IsNumeric(Me.txtAmount.Text) Then
-                        sumPrice = CDec(Me.txtAmount.Text)
+                        amount = CDec(Me.txtAmount.Text)
                     End If
 
                 Else
@@ -1110,7 +1110,7 @@ Partial Public Class Inventory_AddReduceStock_New
     End Sub
 
     Public Sub InitailMaterialInControl(ByVal actionBy As FocusControl)
-        Dim firstPriceex As Decimal = 0.0
+        Dim firstAmount As Decimal = 0.0
 
         Dim resultText As String = ""
 
@@ -1153,7 +1153,7 @@ Partial Public Class Inventory_AddReduceStock_New
                     Call UnitName(docData, FocusControl.Code, -1, listMaterial(0).MaterialID, selUnitID, Request.QueryString("DocumentShopID"))
 
                     If IsNumeric(Me.txtAmount.Text) Then
-                        firstPriceex = CDec(Me.txtAmount.Text)
+                        firstAmount = CDec(Me.txtAmount.Text)
                     End If
 
                 Else
@@ -1173,7 +1173,7 @@ Partial Public Class Inventory_AddReduceStock_New
     End Sub
 
     Public Sub SetMaterialInControl(ByVal focusControls As FocusControl, ByVal materialCode As String, ByVal updateRows As Boolean)
-        Dim firstPriceex As Decimal = 0.0
+        Dim firstAmount As Decimal = 0.0
 
         Dim resultText As String = ""
         Dim listMaterial As New List(Of POSInventoryPOROModule.ListMaterialDetail_Data)
@@ -1184,7 +1184,7 @@ Partial Public Class Inventory_AddReduceStock_New
         Else
             searchCode = materialCode
         End If
-        firstPriceex = CDec(Me.txtAmount.Text)
+        firstAmount = CDec(Me.txtAmount.Text)
 
         If LoadNewDocument(Request.QueryString("DocumentShopID"), Request.QueryString("DocumentID"), Request.QueryString("OldDocumentShopID"), Request.QueryString("OldDocumentID"), resultText) = True Then
             Call DisableButton(docData)
@@ -1201,12 +1201,12 @@ Partial Public Class Inventory_AddReduceStock_New
                     Me.btnSaveMaterial.Disabled = False
                     Me.lbMaterialName.Text = listMaterial(0).MaterialName
                     lbMaterialName.ForeColor = Color.Black
-                    Me.txtAmount.Text = firstPriceex.ToString("###0.00", InvC)
+                    Me.txtAmount.Text = firstAmount.ToString("###0.00", InvC)
 
                     Call UnitName(docData, focusControls, -1, listMaterial(0).MaterialID, CInt(Me.ddlUnit.SelectedValue), Request.QueryString("DocumentShopID"))
 
                     If IsNumeric(Me.txtAmount.Text) Then
-                        firstPriceex = CDec(Me.txtAmount.Text)
+                        firstAmount = CDec(Me.txtAmount.Text)
                     End If
 
                 Else
@@ -1351,8 +1351,8 @@ Partial Public Class Inventory_AddReduceStock_New
         End If
     End Function
 
-    Public Function SaveDocument(ByVal inventoryID As Integer, ByVal toventoryID As Integer, ByVal DocumentDate As Date, ByVal note As String, ByVal invoiceNo As String, ByVal DueDate As Date, ByRef resultText As String) As Boolean
-        If objInv.SaveTransferOrRequestDocumentDataIntoDB(Me.docData, inventoryID, toventoryID, DocumentDate, note, DueDate, invoiceNo, resultText) = True Then
+    Public Function SaveDocument(ByVal inventoryID As Integer, ByVal toInventoryID As Integer, ByVal DocumentDate As Date, ByVal note As String, ByVal invoiceNo As String, ByVal DueDate As Date, ByRef resultText As String) As Boolean
+        If objInv.SaveTransferOrRequestDocumentDataIntoDB(Me.docData, inventoryID, toInventoryID, DocumentDate, note, DueDate, invoiceNo, resultText) = True Then
             Me.hdfDocumentID.Value = docData.DocumentID
             Me.hdfDocumentShopID.Value = docData.DocumentShopID
             Return True
@@ -1550,7 +1550,7 @@ Partial Public Class Inventory_AddReduceStock_New
     End Sub
 
     Protected Sub btnSaveMaterial_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveMaterial.ServerClick
-        Dim price As Decimal
+        Dim amount As Decimal
         Dim discount As Decimal
         Dim discount2 As Decimal
 
@@ -1560,13 +1560,13 @@ Partial Public Class Inventory_AddReduceStock_New
 
         Try
             resultText = ""
-            price = 0.0
+            amount = 0.0
             discount = 0.0
             discount2 = 0.0
             costValue = 0.0
 
             If IsNumeric(Me.txtAmount.Text) Then
-                price = CDec(Me.txtAmount.Text)
+                amount = CDec(Me.txtAmount.Text)
             End If
 
 
@@ -1582,7 +1582,7 @@ Partial Public Class Inventory_AddReduceStock_New
                 End If
 
                 If chkIsMinus = 0 Then
-                    If price > hdfStockOnHand.Value Then
+                    If amount > hdfStockOnHand.Value Then
                         Me.Page.ClientScript.RegisterStartupScript(Me.GetType, "StockAlert", "alert('! สต๊อกสินค้าไม่เพียงพอต่อการปรับสต๊อก กรุณาตรวจสอบสต๊อกสินค้าอีกครั้ง');", True)
                         Exit Sub
                     End If
@@ -1590,7 +1590,7 @@ Partial Public Class Inventory_AddReduceStock_New
             End If
 
             If Request.QueryString("Action") = 2 Then
-                If AddMaterialInDocDetial(CInt(Me.hdfMaterialID.Value), price, CInt(Me.ddlUnit.SelectedValue), Me.lbMaterialStock.Text, resultText) = True Then
+                If AddMaterialInDocDetial(CInt(Me.hdfMaterialID.Value), amount, CInt(Me.ddlUnit.SelectedValue), Me.lbMaterialStock.Text, resultText) = True Then
                     Response.Redirect("AddReduceStock_New.aspx?Action=2&DocumentID=" & Me.hdfDocumentID.Value & "&DocumentShopID=" & Me.hdfDocumentShopID.Value & pms_url)
                 Else
                     msgResponse.Text = resultText
@@ -1599,7 +1599,7 @@ Partial Public Class Inventory_AddReduceStock_New
                     Call ShowReport(docData, FocusControl.Initail)
                 End If
             ElseIf Request.QueryString("Action") = 3 Then
-                If UpdateMaterialInDocDetial(CInt(Me.hdfIndexList.Value), CInt(Me.hdfMaterialID.Value), price, CInt(Me.ddlUnit.SelectedValue), Me.lbMaterialStock.Text, resultText) = True Then
+                If UpdateMaterialInDocDetial(CInt(Me.hdfIndexList.Value), CInt(Me.hdfMaterialID.Value), amount, CInt(Me.ddlUnit.SelectedValue), Me.lbMaterialStock.Text, resultText) = True Then
                     Response.Redirect("AddReduceStock_New.aspx?Action=2&DocumentID=" & Me.hdfDocumentID.Value & "&DocumentShopID=" & Me.hdfDocumentShopID.Value & pms_url)
                 Else
                     msgResponse.Text = resultText
