@@ -353,15 +353,11 @@ Partial Public Class Inventory_AddReduceStock_New
     End Sub
 
     Public Sub ShowReport(ByVal objDocData As POSInventoryPOROModule.Document_Data, ByVal actionBy As FocusControl)
-        Dim _codeReplace As String = ""
-        Dim _nameReplace As String = ""
-        Dim _extra1Replace As String = ""
 
         Dim selectDocDetailId As Integer = 0
         Dim idx_focuse As Integer = 0
         Dim val As Integer = 0
         Dim strTrStyle As String = ""
-        Dim strBody As String = ""
         Dim focusMaterialCode As String = ""
 
         Dim foundFocuMaterial As Boolean = False
@@ -1020,9 +1016,7 @@ Partial Public Class Inventory_AddReduceStock_New
 
     Public Sub UnitName(ByVal docData As POSInventoryPOROModule.Document_Data, ByVal actionby As FocusControl, ByVal editDocDetailID As Integer, ByVal materialID As Integer, ByVal selUnitID As Integer, ByVal ShopID As Integer)
         Dim listUnits As New List(Of POSInventoryPOROModule.MaterialUnitForDocDetail_Data)
-        Dim resultText As String = ""
 
-        Dim msgExists As String = ""
         Dim ListItemDropDownList As ListItem
         Dim selUnitLargeID As Integer
         Me.ddlUnit.Items.Clear()
@@ -1100,7 +1094,6 @@ Partial Public Class Inventory_AddReduceStock_New
         End If
 
         Me.lbMaterialStock.Text = strStockOnHand
-        Me.lbMaterialName.Text = Me.lbMaterialName.Text
 
 
         Me.hdfMaterialID.Value = materialID
@@ -1330,7 +1323,6 @@ Partial Public Class Inventory_AddReduceStock_New
     End Function
 
     Public Function CreateNewDocument(ByVal documentId As Integer, ByVal documentShopId As Integer, ByVal documentStatusId As Integer, ByVal refDocumentShopID As Integer, ByRef resultText As String) As Boolean
-        Dim documentdate As Date
         Dim inv_id As Integer
 
         If Me.ddlInv.SelectedValue = -1 Then
@@ -1338,7 +1330,6 @@ Partial Public Class Inventory_AddReduceStock_New
         Else
             inv_id = CInt(Me.ddlInv.SelectedValue)
         End If
-        documentdate = Now
 
         If objInv.AddReduce_NewDocument(DocumentTypeID, inv_id, Me.docData, resultText) = True Then
             Me.hdfDocumentID.Value = Me.docData.DocumentID
@@ -1403,8 +1394,6 @@ Partial Public Class Inventory_AddReduceStock_New
         Else
             If docData.DocumentDate = newDocumentDate Then
                 newDocumentDate = docData.DocumentDate
-            Else
-                newDocumentDate = newDocumentDate
             End If
             Return True
         End If
@@ -1477,7 +1466,6 @@ Partial Public Class Inventory_AddReduceStock_New
         Dim documentId As Integer = 0
         Dim documentShopID As Integer = 0
         Dim foundDocument As Boolean
-        Dim auditFildByID(2) As String
 
         If Request.QueryString("Action") Is Nothing = True Or Request.QueryString("Action") = 1 Then
             documentId = CInt(Me.hdfDocumentID.Value)
@@ -1551,19 +1539,12 @@ Partial Public Class Inventory_AddReduceStock_New
 
     Protected Sub btnSaveMaterial_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveMaterial.ServerClick
         Dim amount As Decimal
-        Dim discount As Decimal
-        Dim discount2 As Decimal
-
-        Dim costValue As Decimal
         Dim resultText As String
         Dim foundDocument As Boolean
 
         Try
             resultText = ""
             amount = 0.0
-            discount = 0.0
-            discount2 = 0.0
-            costValue = 0.0
 
             If IsNumeric(Me.txtAmount.Text) Then
                 amount = CDec(Me.txtAmount.Text)
@@ -1623,7 +1604,6 @@ Partial Public Class Inventory_AddReduceStock_New
         Dim resultText As String = ""
         Dim documentId As Integer = 0
         Dim documentShopID As Integer = 0
-        Dim dtMaterialInStock As New DataTable
         Dim ListMaterialInStock As List(Of POSInventoryPOROModule.MaterialTransferAndCurrentAmount_Data)
 
         If Request.QueryString("Action") Is Nothing = True Or Request.QueryString("Action") = 1 Then
@@ -1766,7 +1746,6 @@ Partial Public Class Inventory_AddReduceStock_New
     Protected Sub btnPrint_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPrint.ServerClick
 
         Dim windowsOpener As String = ""
-        Dim reportId As Integer = 1
         windowsOpener = "window.open('Report/CRReportTransferDocument.aspx?viewRPT=1&DocumentID=" & Me.hdfDocumentID.Value & "&DocumentShopID=" & Me.hdfDocumentShopID.Value & "&selInvID=" & Me.ddlInv.SelectedValue & pms_url & "','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
 
         Me.Page.ClientScript.RegisterStartupScript(Me.GetType, "KEY", windowsOpener, True)
